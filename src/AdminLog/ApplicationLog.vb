@@ -1,0 +1,14 @@
+Imports System.IO
+
+Namespace AdminLog
+    ''' <summary>
+    ''' Appends decoding errors to a dated file in the Log folder beside the running assembly.
+    ''' </summary>
+    Public Class ApplicationLog
+        Public Shared Sub WriteErrorLog(ex As Exception)
+            Dim folder As String = Path.Combine(Path.GetDirectoryName(GetType(ApplicationLog).Assembly.Location), "Log")
+            Directory.CreateDirectory(folder)
+            File.AppendAllText(Path.Combine(folder, $"Error_{Now:yyyyMMdd}.log"), $"{Now:yyyy-MM-dd HH:mm:ss.fff} {ex}{vbCrLf}")
+        End Sub
+    End Class
+End Namespace
