@@ -85,7 +85,7 @@ Public Class FrameTests
 
     <Fact>
     Public Sub FrameTooShortForItsCommandIsLogged()
-        Dim log = Path.Combine(Path.GetDirectoryName(GetType(DataTypes).Assembly.Location), "Log", $"Error_{Now:yyyyMMdd}.log")
+        Dim log = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Log", $"Error_{Now:yyyyMMdd}.log")
         Dim before = If(File.Exists(log), New FileInfo(log).Length, 0)
         Dim frame = C5Reply.Take(12).ToArray()
         frame(4) = 10
