@@ -55,6 +55,8 @@ Public Class FrameTests
         Assert.EndsWith("参数5：编号17:输出低电平;编号18:输出低电平;编号19:输出低电平;编号20:输出低电平;", lines(1))
         ' A byte 4 that is not the one paired with the command adds only the empty line.
         Assert.Equal({""}, Decode485(Rs485(5, &H10, 3, 0, 0, 8, 0, &H21, 0)))
+        ' With byte 5 at 0 the frame also passes the C5 check, which comes first.
+        Assert.Equal("C5_MUSIC--查询当前播放状态", Decode485(Rs485(3, &H10, 3, 0, 0, 12, 0, &H21, &H20, &HE4, 0, 0, &H55))(0))
     End Sub
 
     <Fact>
