@@ -271,7 +271,7 @@ Public Class C5_MUSIC
         Try
             Dim serialnumberb1 As Byte = data_count(13)
             Dim serialnumberb2 As Byte = data_count(14)
-            MUSIC.Append($" 文件序号:{serialnumberb1 + serialnumberb2};")
+            MUSIC.Append($" 文件序号:{serialnumberb1 * 256 + serialnumberb2};")
             Music_Realtime_volume(data_count, MUSIC)
         Catch ex As Exception
             WriteErrorLog(ex)
@@ -558,7 +558,7 @@ Public Class C5_MUSIC
         Try
             Dim serialnumberb1 As Byte = data_count(13)
             Dim serialnumberb2 As Byte = data_count(14)
-            MUSIC.Append($" 助眠播放上升阶段总时间:{serialnumberb1 + serialnumberb2}s,")
+            MUSIC.Append($" 助眠播放上升阶段总时间:{serialnumberb1}s,")
             MUSIC = Room_Drop_volume_gradient(data_count, MUSIC)
         Catch ex As Exception
             WriteErrorLog(ex)
@@ -571,7 +571,7 @@ Public Class C5_MUSIC
         Try
             Dim serialnumberb1 As Byte = data_count(13)
             Dim serialnumberb2 As Byte = data_count(14)
-            MUSIC.Append($"助眠播放下降阶段总时间:{serialnumberb1 + serialnumberb2}s,")
+            MUSIC.Append($"助眠播放下降阶段总时间:{serialnumberb2}s,")
 
             ' Bytes 15 and 16 are the sleep-aid highest and lowest volume, printed as plain
             ' decimal.

@@ -346,7 +346,7 @@ Partial Public Class CS_IO_Type
                 Case 2
                     str.Append("DI编号7:PTR类型;")
                 Case 3
-                    str.Append("DI_DOORBELL:干接点类型;")
+                    str.Append("DI编号7:干接点类型;")
             End Select
             Select Case data14
                 Case 0
@@ -356,7 +356,7 @@ Partial Public Class CS_IO_Type
                 Case 2
                     str.Append("DI编号8:PTR类型; ")
                 Case 3
-                    str.Append("编号8:干接点类型; ")
+                    str.Append("DI编号8:干接点类型; ")
             End Select
             ' The chain continues with the next input byte. An exception there is caught at
             ' that level, so the text for inputs 1 to 8 is kept.

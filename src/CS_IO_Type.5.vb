@@ -349,10 +349,9 @@ Partial Public Class CS_IO_Type
     End Function
     Public Function DI_time_detecting_chattering_threshold_value(data_count() As Byte, str As StringBuilder) As StringBuilder
         Try
-            ' Min comes from bytes 31 and 32 and max from bytes 33 and 34. Each pair prints as its
-            ' two decimal byte values written side by side with no separator, so bytes 1 and 44
-            ' print as "144".
-            str.Append(String.Format("阈值min:{0}{1},阈值max:{2}{3};", data_count(31), data_count(32), data_count(33), data_count(34)))
+            ' Min comes from bytes 31 and 32 and max from bytes 33 and 34, each big-endian, so
+            ' bytes 1 and 44 print as 300.
+            str.Append(String.Format("阈值min:{0},阈值max:{1};", data_count(31) * 256 + data_count(32), data_count(33) * 256 + data_count(34)))
         Catch ex As Exception
             deviceparsingdatalog.AdminLog.ApplicationLog.WriteErrorLog(ex)
         End Try

@@ -111,7 +111,7 @@ Partial Public Class CS_IO_Type
                 Case 2
                     str.Append("DI编号7:PTR类型;")
                 Case 3
-                    str.Append("DI_DOORBELL:干接点类型;")
+                    str.Append("DI编号7:干接点类型;")
             End Select
             Select Case DI_input_detecion_mode2_value4
                 Case 0

@@ -28,8 +28,8 @@ Partial Public Class CS_IO_Type
             ' the text built so far is returned.
             Dim stype As Byte = data_count(7)
             Dim sPage As Byte = data_count(8)
-            ' The two bytes are added as numbers, not joined as text, e.g. 1 and 2 show as 3.
-            strContent.Append(String.Format("软件版本:{0};", stype + sPage))
+            ' The two bytes are shown dotted, e.g. 1 and 2 show as 1.2.
+            strContent.Append(String.Format("软件版本:{0}.{1};", stype, sPage))
 
         Catch ex As Exception
             AdminLog.ApplicationLog.WriteErrorLog(ex)

@@ -137,8 +137,8 @@ Public Class NetworkData
                     Dim version_number As String = System.Text.Encoding.UTF8.GetString(data.Skip(20).Take(20).ToArray)
                     Dim config_version_number As String = data(41) * 256 + data(40)  '配置数据版本号
                     Dim dns_address As String = String.Format("{0}.{1}.{2}.{3}", data(43), data(44), data(45), data(46))   'DNS服务器地址
-                    Dim house_type_remarks As String = DataTypes.ByteToInt(data.Skip(47).Take(16).ToArray)     '房型备注
-                    Dim room_number_remarks As String = DataTypes.ByteToInt(data.Skip(63).Take(16).ToArray)     '房号备注
+                    Dim house_type_remarks As String = System.Text.Encoding.UTF8.GetString(data.Skip(47).Take(16).ToArray)     '房型备注
+                    Dim room_number_remarks As String = System.Text.Encoding.UTF8.GetString(data.Skip(63).Take(16).ToArray)     '房号备注
                     Dim house_type_number As String = DataTypes.ByteToInt(data.Skip(79).Take(4).ToArray).ToString  '房型（图纸）编号
                     Dim room_number As String = DataTypes.ByteToInt(data.Skip(83).Take(4).ToArray).ToString     '房号编号
                     ' The format string spans two source lines, so the output contains a line
@@ -178,8 +178,8 @@ Public Class NetworkData
                             sb.Append("状态：文件MD5值错误;")
                     End Select
                 Case states.发送
-                    Dim ip As String = String.Format("{0}.{1}.{2}.{3}", data(5), data(6), data(7), data(8))    '配置软件IP地址
-                    Dim port As String = data(10) * 256 + data(9)   '配置端口号
+                    Dim ip As String = String.Format("{0}.{1}.{2}.{3}", data(0), data(1), data(2), data(3))    '配置软件IP地址
+                    Dim port As String = data(5) * 256 + data(4)   '配置端口号
                     Dim md5_Value As String = System.Text.Encoding.UTF8.GetString(data.Skip(6).Take(16).ToArray)     '升级文件MD5值
                     Dim total_blocks As String = data(23) * 256 + data(22)   '文件总块数
                     sb.Append(String.Format("配置软件IP地址：{0};配置端口号：{1};升级文件MD5值：{2};文件总块数：{3}", ip, port, md5_Value, total_blocks))
@@ -255,7 +255,7 @@ Public Class NetworkData
                                 sb.Append(String.Format("设备内容:{0};", data(number + 5)))
                             Case 4
                                 sb.Append(String.Format("设备参数{0}：上报设备类型:{1}(服务信息);上报设备地址:{2};", j, report_device_type, report_device_address))
-                                Select Case data(3) And &HFF
+                                Select Case data(number + 3) And &HFF
                                     Case 1
                                         sb.Append("服务场景:入住;")
                                     Case 2
@@ -330,8 +330,8 @@ Public Class NetworkData
                                 ' Shifting a Byte right by 7 leaves only bit 7, so pwr is 1 for
                                 ' action bytes &H80 and above and 0 otherwise.
                                 Dim pwr As Byte = (data(number + 4) >> 7) And &H3   '开关机
-                                Dim mode As Byte = (data(number + 4) >> 5) And &HF      '模式
-                                Dim fan As Byte = (data(number + 4) >> 3) And &HF   '风速
+                                Dim mode As Byte = (data(number + 4) >> 5) And &H3      '模式
+                                Dim fan As Byte = (data(number + 4) >> 3) And &H3   '风速
                                 Dim valve As Byte = (data(number + 4) >> 2) And &H3 '阀门
                                 Dim settemp As Byte = (data(number + 5) >> 5) And &H7 Or (data(number + 4) << 3) And &H1F   '设置温度
                                 ' Room temperature is the low 5 bits of the content byte, so its
@@ -375,20 +375,20 @@ Public Class NetworkData
                                 sb.Append(String.Format("设备参数{0}：上报设备类型:{1}(空气质量检测设备);上报设备地址:{2};", j, report_device_type, report_device_address))
                                 Select Case data(number + 3) And &HF
                                     Case 1
-                                        sb.Append(String.Format("002浓度:{0}", CInt(data(number + 5)) * 256 + data(4)))
+                                        sb.Append(String.Format("002浓度:{0}", CInt(data(number + 5)) * 256 + data(number + 4)))
                                     Case 2
-                                        sb.Append(String.Format("甲醛浓度:{0}", CInt(data(number + 5)) * 256 + data(4)))
+                                        sb.Append(String.Format("甲醛浓度:{0}", CInt(data(number + 5)) * 256 + data(number + 4)))
                                 End Select
-                                sb.Append(String.Format("设备内容:{0}", CInt(data(number + 5)) * 256 + data(4)))
+                                sb.Append(String.Format("设备内容:{0}", CInt(data(number + 5)) * 256 + data(number + 4)))
                             Case 10
                                 sb.Append(String.Format("设备参数{0}：上报设备类型:{1}(插卡取电);上报设备地址:{2};上报设备状态:{3};", j,
                                                                                              report_device_type, report_device_address, report_device_state))
                                 ' Card action is bit 7 of the action byte: 1 for &H80 and above,
                                 ' otherwise 0.
                                 Dim card_action As Byte = (data(number + 4) >> 7) And &H3   '卡动作
-                                ' Card identity is the high nibble of the action byte. &H25 gives
-                                ' 2, shown as 服务员. Values 7 to 15 print no identity text.
-                                Dim card_identity As Byte = (data(number + 4) >> 4) And &HF     '卡身份
+                                ' Card identity is bits 6-4 of the action byte. &H25 gives 2, shown
+                                ' as 服务员. Value 7 prints no identity text.
+                                Dim card_identity As Byte = (data(number + 4) >> 4) And &H7     '卡身份
                                 sb.Append(String.Format("卡动作:{0}", card_action))
                                 Select Case card_identity
                                     Case 0
@@ -406,12 +406,12 @@ Public Class NetworkData
                                     Case 6
                                         sb.Append("卡身份:高频卡;")
                                 End Select
-                                sb.Append(String.Format("备用:{0};编号:{1}", data(number + 4) And &HF, data(5)))
+                                sb.Append(String.Format("备用:{0};编号:{1}", data(number + 4) And &HF, data(number + 5)))
                             Case 11 '地暖
                                 sb.Append(String.Format("设备参数{0}：上报设备类型:{1}(地暖);上报设备地址:{2};上报设备状态:{3};", j,
                                                                                           report_device_type, report_device_address, report_device_state))
                                 Dim pwr As Byte = (data(number + 4) >> 7) And &H3   '开关机
-                                Dim mode As Byte = (data(number + 4) >> 5) And &HF      '模式
+                                Dim mode As Byte = (data(number + 4) >> 5) And &H3      '模式
                                 Dim valve As Byte = (data(number + 4) >> 4) And &H3 '阀门
                                 Dim settemp As Byte = (data(number + 5) >> 6) And &H3F Or (data(number + 4) << 4) And &HFF '设置温度
                                 ' Here room temperature is the low 6 bits of the content byte,
@@ -545,7 +545,7 @@ Public Class NetworkData
                         End Select
                         sb.Append(String.Format("故障设备参数{0}：故障设备类型:{1};故障设备地址:{2};故障设备的回路地址:{3};故障设备状态:{4};", j,
                                                                                       fault_device_type, fault_device_address, fault_device_clibarator_address, fault_device_state_content))
-                        number += 5
+                        number += 6
                     Next
                 End If
             End If
@@ -609,10 +609,10 @@ Public Class NetworkData
         Dim sb As System.Text.StringBuilder = New System.Text.StringBuilder
         Try
             Dim operatime As String = String.Format("当前运行时间:{0}{1}年{2}月{3}日;", data(0), data(1), data(2), data(3)) '当前运行时间
-            Dim authorized As String = String.Format("当前授权时间:{0}{1}年{2}月{3}日;", data(0), data(1), data(2), data(3))  '当前授权时间
-            ' The version text is bytes 6 to 25 decoded as UTF-8; any zero padding stays in the
+            Dim authorized As String = String.Format("当前授权时间:{0}{1}年{2}月{3}日;", data(4), data(5), data(6), data(7))  '当前授权时间
+            ' The version text is bytes 8 to 27 decoded as UTF-8; any zero padding stays in the
             ' string.
-            Dim version_number As String = System.Text.Encoding.UTF8.GetString(data.Skip(6).Take(20).ToArray)   '版本号
+            Dim version_number As String = System.Text.Encoding.UTF8.GetString(data.Skip(8).Take(20).ToArray)   '版本号
             sb.Append(String.Format("{0}{1}软件版本号:{2};", operatime, authorized, version_number))
         Catch ex As Exception
             AdminLog.ApplicationLog.WriteErrorLog(ex)
@@ -780,7 +780,7 @@ Public Class NetworkData
                             sb.Append("有误")
                     End Select
                 Case states.发送
-                    Dim data_485 As Integer = data(1)  '透传数据传输的485端口
+                    Dim data_485 As Integer = data(0)  '透传数据传输的485端口
                     sb.Append(String.Format("透传数据传输--485端口:{0};", data_485))
                     Select Case data(1)
                         Case 1  '波特率
@@ -840,7 +840,7 @@ Public Class NetworkData
                 Case states.发送
                     Dim local_button_state As Integer = DataTypes.ByteToInt(data.Skip(1).Take(16).ToArray) '本机按键FF：长有效acd
                     Dim ip_address As String = String.Format("{0}.{1}.{2}.{3}", data(17), data(18), data(19), data(20)) 'IP地址的地址
-                    Dim server_ip_address As String = String.Format("{0}.{1}.{2}.{3}", data(17), data(18), data(19), data(20)) '服务器IP地址
+                    Dim server_ip_address As String = String.Format("{0}.{1}.{2}.{3}", data(25), data(26), data(27), data(28)) '服务器IP地址
                     Dim subnet_mask As String = String.Format("{0}.{1}.{2}.{3}", data(21), data(22), data(23), data(24)) '子网掩码
                     Dim dns_address As String = String.Format("{0}.{1}.{2}.{3}", data(29), data(30), data(31), data(32)) 'DNS地址
                     Dim dns_port As String = DataTypes.ByteToInt(data.Skip(33).Take(4).ToArray).ToString 'DNS 端口
@@ -862,7 +862,7 @@ Public Class NetworkData
                     Dim room_remarks_id As String = System.Text.Encoding.UTF8.GetString(data.Skip(161).Take(16).ToArray)     '房间备注   
                     Dim mcu_machine_type_name As String = System.Text.Encoding.UTF8.GetString(data.Skip(257).Take(64).ToArray)     'MCU机型名称   
                     Dim central_control_machine_type_name As String = System.Text.Encoding.UTF8.GetString(data.Skip(321).Take(64).ToArray)     '中控机型名称
-                    Dim read_register_address As String = System.Text.Encoding.UTF8.GetString(data.Skip(385).Take(16).ToArray)     '读取寄存器地址
+                    Dim read_register_address As String = System.Text.Encoding.UTF8.GetString(data.Skip(385).Take(4).ToArray)     '读取寄存器地址
                     Dim read_register_content As String = System.Text.Encoding.UTF8.GetString(data.Skip(389).Take(16).ToArray)     '读取寄存器内容
                     ' The literal spans several source lines, so the output contains line breaks
                     ' and the indentation spaces at the start of each continuation line.
@@ -871,7 +871,7 @@ Public Class NetworkData
                         项目编号:{10};房号ID:{11};房型ID:{12};配置数据版本号:{13};
                         房态:{14};季节:{15};锁定状态:{16};授权时间:{17};授权天数:{18};
                         房号备注:{19};房型备注:{20};房间备注:{21};MCU机型名称:{22};
-                        中控机型名称:{23};读取寄存器地址:{24};读取寄存器内容:{25};", data(0), local_button_state, ip_address, ip_address, subnet_mask, dns_port, software_version_number, host_version_number, host_time, mac_address, project_number, room_id, house_type_id, distribution_version_number, room_status, season, lock_state, time_authorization, date_authorization, room_remarks, house_type_remarks, room_remarks_id, mcu_machine_type_name, central_control_machine_type_name, read_register_address, read_register_content))
+                        中控机型名称:{23};读取寄存器地址:{24};读取寄存器内容:{25};", data(0), local_button_state, ip_address, server_ip_address, subnet_mask, dns_port, dns_address, software_version_number, host_time, mac_address, project_number, room_id, house_type_id, distribution_version_number, room_status, season, lock_state, time_authorization, date_authorization, room_remarks, house_type_remarks, room_remarks_id, mcu_machine_type_name, central_control_machine_type_name, read_register_address, read_register_content))
                 Case states.接收
                     ' 接收 takes the count from byte 4 and decodes the start address in bytes 5-8 as
                     ' UTF-8 text, not as dotted numbers.
@@ -1028,7 +1028,7 @@ Public Class NetworkData
                     sb.Append(String.Format("固件版本号:{0}", System.Text.Encoding.UTF8.GetString(data.Skip(1).Take(20).ToArray)))
                 Case states.发送
                     sb.Append(String.Format("配置软件IP地址:{0}.{1}.{2}.{3}", data(0), data(1), data(2), data(3)))
-                    sb.Append(String.Format("配置端口号:{0}", DataTypes.ByteToInt(data.Skip(4).Take(4).ToArray)))
+                    sb.Append(String.Format("配置端口号:{0}", DataTypes.ByteToInt(data.Skip(4).Take(2).ToArray)))
                     sb.Append(String.Format("升级文件MD5值:{0}", System.Text.Encoding.UTF8.GetString(data.Skip(6).Take(16).ToArray)))
                     sb.Append(String.Format("文件总块数:{0}", DataTypes.ByteToInt(data.Skip(22).Take(4).ToArray)))
             End Select
@@ -1115,7 +1115,7 @@ Public Class NetworkData
                     sb.Append(String.Format("固件版本号:{0}", System.Text.Encoding.UTF8.GetString(data.Skip(1).Take(20).ToArray)))
                 Case states.发送
                     sb.Append(String.Format("配置软件IP地址:{0}.{1}.{2}.{3}", data(0), data(1), data(2), data(3)))
-                    sb.Append(String.Format("配置端口号:{0}", DataTypes.ByteToInt(data.Skip(4).Take(4).ToArray)))
+                    sb.Append(String.Format("配置端口号:{0}", DataTypes.ByteToInt(data.Skip(4).Take(2).ToArray)))
                     sb.Append(String.Format("升级文件MD5值:{0}", System.Text.Encoding.UTF8.GetString(data.Skip(6).Take(16).ToArray)))
                     sb.Append(String.Format("文件总块数:{0}", DataTypes.ByteToInt(data.Skip(22).Take(4).ToArray)))
             End Select
