@@ -315,6 +315,7 @@ Public Class DbExecutor
         ' Only the latest transaction is kept. CommitTransaction and RollbackTransaction need this
         ' to have been called first.
         _transaction = _connection.BeginTransaction()
+        _command.Transaction = _transaction
         Return _transaction
     End Function
 

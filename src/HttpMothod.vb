@@ -26,8 +26,9 @@ Public NotInheritable Class HttpMothod
         NewStream.Write(bytes, 0, bytes.Length)
         NewStream.Close()
         'Get Status
-        Dim reader As New StreamReader(request.GetResponse.GetResponseStream)
-        Return reader.ReadToEnd
+        Using reader As New StreamReader(request.GetResponse.GetResponseStream)
+            Return reader.ReadToEnd
+        End Using
     End Function
 
     Public Shared Function PostData2(ByVal url As String, ByVal data As String) As String
@@ -45,8 +46,9 @@ Public NotInheritable Class HttpMothod
         NewStream.Write(bytes, 0, bytes.Length)
         NewStream.Close()
         'Get Status
-        Dim reader As New StreamReader(request.GetResponse.GetResponseStream)
-        Return reader.ReadToEnd
+        Using reader As New StreamReader(request.GetResponse.GetResponseStream)
+            Return reader.ReadToEnd
+        End Using
     End Function
 #End Region
 

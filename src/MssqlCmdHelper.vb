@@ -5,8 +5,8 @@ Public Class MssqlCmdHelper
     ''' SQL Server identifiers are quoted with square brackets on either side.
     ''' </summary>
     Public Sub New()
-        MyBase.FiledSuffix = "["c
-        MyBase.FiledPrefix = "]"c
+        MyBase.FiledSuffix = "]"c
+        MyBase.FiledPrefix = "["c
     End Sub
 
 End Class

@@ -2,8 +2,8 @@ Public Class SqliteCmdHelper
     Inherits DbCmdHelper
 
     Public Sub New()
-        MyBase.FiledSuffix = "["c
-        MyBase.FiledPrefix = "]"c
+        MyBase.FiledSuffix = "]"c
+        MyBase.FiledPrefix = "["c
     End Sub
 
     ''' <summary>

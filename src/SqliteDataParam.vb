@@ -87,15 +87,16 @@ Public Class SqliteDataParam
                 sBuilder.Append($" {Me.DataType}")
         End Select
 
-        ' Unlike the MySQL builder, AUTOINCREMENT is added for any DataType.
-        If Me.IsAutoIncrement Then
-            sBuilder.Append($" AUTOINCREMENT")
-        End If
-
         ' IsNull starts True, so the default clause is Default Null.
         sBuilder.Append(IIf(Me.IsNull, " Default Null", " Not Null"))
         If Me.IsPrimaryKey Then
             sBuilder.Append($" PRIMARY KEY")
+        End If
+
+        ' Unlike the MySQL builder, AUTOINCREMENT is added for any DataType. SQLite takes it only
+        ' right after PRIMARY KEY.
+        If Me.IsAutoIncrement Then
+            sBuilder.Append($" AUTOINCREMENT")
         End If
         Return sBuilder.ToString()
     End Function

@@ -73,7 +73,7 @@ Public Class DbExecutorTests
             db.ClearDbParameter()
             Assert.Empty(db.Command.Parameters)
 
-            db.BeginTransaction()
+            Assert.Same(db.BeginTransaction(), db.Command.Transaction)
             db.ExecuteNonQuery($"Insert into `{table}` (`name`) Values ('kept');")
             db.CommitTransaction()
             db.BeginTransaction()
@@ -125,8 +125,9 @@ Public Class DbExecutorTests
                 db.ExecuteNonQuery(sql.AddCol("dpdl_cols", New DatabaseData With {.ColumnName = "code", .DataType = DatabaseData.TypeEnum.Char, .DataTypeLength = 4}))
                 db.ExecuteNonQuery(sql.AddCols("dpdl_cols", New List(Of DatabaseData) From {
                     New DatabaseData With {.ColumnName = "note", .DataType = DatabaseData.TypeEnum.Text},
-                    New DatabaseData With {.ColumnName = "count", .DataType = DatabaseData.TypeEnum.Int, .IsNull = False}}))
-                Assert.Equal({"name", "id", "code", "note", "count"}, Columns(db, "dpdl_cols"))
+                    New DatabaseData With {.ColumnName = "count", .DataType = DatabaseData.TypeEnum.Int, .IsNull = False},
+                    New DatabaseData With {.ColumnName = "hits", .DataType = DatabaseData.TypeEnum.IntUnsigned}}))
+                Assert.Equal({"name", "id", "code", "note", "count", "hits"}, Columns(db, "dpdl_cols"))
             Finally
                 db.ExecuteNonQuery(sql.DropTable("dpdl_cols"))
             End Try
@@ -140,6 +141,9 @@ Public Class DbExecutorTests
             Dim note As New SqliteDataParam With {.ColumnName = "note", .DataType = SqliteDataParam.DataTypeEnum.Nvarchar, .DataTypeLength = 32}
             db.ExecuteNonQuery($"Alter Table `cols` Add Column {note.ToAddColString()};")
             Assert.Equal({"name", "note"}, Columns(db, "cols"))
+            Dim id As New SqliteDataParam With {.ColumnName = "id", .DataType = SqliteDataParam.DataTypeEnum.Integer, .IsAutoIncrement = True, .IsNull = False, .IsPrimaryKey = True}
+            db.ExecuteNonQuery(db.CmdHelper.CreateTable("ids", id.ToAddColString()))
+            Assert.Equal({"id"}, Columns(db, "ids"))
         End Using
     End Sub
 End Class

@@ -37,6 +37,8 @@ Namespace Database.Base
                     If IsAutoIncrement Then
                         s.Append(" AUTO_INCREMENT")
                     End If
+                Case TypeEnum.IntUnsigned
+                    s.Append(" Int Unsigned")
                 Case Else
                     s.Append(String.Format(" {0}", DataType))
             End Select
@@ -48,7 +50,8 @@ Namespace Database.Base
             Return s.ToString
         End Function
         ''' <summary>
-        ''' Member names are written as the SQL type, and the brackets only escape VB keywords.
+        ''' Member names are written as the SQL type (IntUnsigned as Int Unsigned), and the brackets
+        ''' only escape VB keywords.
         ''' </summary>
         Public Enum TypeEnum
             Bit

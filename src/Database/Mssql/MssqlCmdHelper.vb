@@ -4,8 +4,8 @@ Namespace Database.Mssql
         Public Sub New()
             MyBase.New()
             ' SQL Server delimits identifiers with square brackets instead of backticks.
-            MyBase.FiledSuffix = "["c
-            MyBase.FiledPrefix = "]"c
+            MyBase.FiledSuffix = "]"c
+            MyBase.FiledPrefix = "["c
         End Sub
 
 
