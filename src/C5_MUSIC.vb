@@ -557,7 +557,6 @@ Public Class C5_MUSIC
     Public Function Room_Up_volume_gradient(data_count As Byte(), MUSIC As StringBuilder) As StringBuilder
         Try
             Dim serialnumberb1 As Byte = data_count(13)
-            Dim serialnumberb2 As Byte = data_count(14)
             MUSIC.Append($" 助眠播放上升阶段总时间:{serialnumberb1}s,")
             MUSIC = Room_Drop_volume_gradient(data_count, MUSIC)
         Catch ex As Exception
@@ -569,7 +568,6 @@ Public Class C5_MUSIC
     '助眠播放下降阶段总时间，助眠最高音量，助眠最低音量
     Public Function Room_Drop_volume_gradient(data_count As Byte(), MUSIC As StringBuilder) As StringBuilder
         Try
-            Dim serialnumberb1 As Byte = data_count(13)
             Dim serialnumberb2 As Byte = data_count(14)
             MUSIC.Append($"助眠播放下降阶段总时间:{serialnumberb2}s,")
 
