@@ -111,7 +111,6 @@ Public Class C5_MUSIC
             Select Case data_count(7)
                 Case &H20
                     MUSIC.Add("发送")
-                    Dim ByteValue1 As Byte = data_count(1)
                     ' Byte 1 bits 7-6 give first or resend and single or group. Bits 3-0 give the
                     ' sequence number, 0 to 15. Bits 5-4 are not shown. Example: 0x85 has top bits
                     ' 2, which gives (重发，单发), and sequence 5.
@@ -131,7 +130,6 @@ Public Class C5_MUSIC
 
                 Case &H30
                     MUSIC.Add("回复")
-                    Dim ByteValue As Byte = data_count(1)
                     Dim Upper2Bits As Byte = (data_count(1) >> 6) And &H3
 
                     Dim Lower4Bits As Byte = data_count(1) And &HF
@@ -297,16 +295,16 @@ Public Class C5_MUSIC
 
             ' Bytes 16 to 19 are printed as plain decimal, in this order: global percentage,
             ' music, prompt tone, doorbell.
-            Dim b As Byte = data_count(16)
-            Dim c As Byte = data_count(17)
-            Dim d As Byte = data_count(18)
-            Dim e As Byte = data_count(19)
+            Dim globalVolume As Byte = data_count(16)
+            Dim musicVolume As Byte = data_count(17)
+            Dim promptVolume As Byte = data_count(18)
+            Dim doorbellVolume As Byte = data_count(19)
 
-            MUSIC.Append($" 全局百分比音量:{b},")
-            MUSIC.Append($"音乐音量:{c},")
+            MUSIC.Append($" 全局百分比音量:{globalVolume},")
+            MUSIC.Append($"音乐音量:{musicVolume},")
 
-            MUSIC.Append($"提示音音量:{d},")
-            MUSIC.Append($"门铃音量:{e};")
+            MUSIC.Append($"提示音音量:{promptVolume},")
+            MUSIC.Append($"门铃音量:{doorbellVolume};")
         Catch ex As Exception
             WriteErrorLog(ex)
             Return MUSIC
@@ -338,14 +336,14 @@ Public Class C5_MUSIC
                         str.Append($"(重发，群发)发送序号：{Lower4Bits},")
                     End If
 
-                    Dim z As Byte = data_count(8)
-                    Dim y As Byte = data_count(9)
-                    Dim x As Byte = data_count(10)
+                    Dim defaultVolume As Byte = data_count(8)
+                    Dim maxVolume As Byte = data_count(9)
+                    Dim minVolume As Byte = data_count(10)
 
                     ' These fields are appended with no separator between them.
-                    str.Append($"默认音量：{z}")
-                    str.Append($"最大音量：{y}")
-                    str.Append($"最小音量：{x}(不支持设置)")
+                    str.Append($"默认音量：{defaultVolume}")
+                    str.Append($"最大音量：{maxVolume}")
+                    str.Append($"最小音量：{minVolume}(不支持设置)")
 
                     ' Prompt and doorbell volumes are always written as 0; the frame is not read
                     ' for them.
@@ -354,7 +352,6 @@ Public Class C5_MUSIC
                 '回复
                 Case &H31
                     MUSIC.Add("回复")
-                    Dim ByteValue As Byte = data_count(1)
                     Dim Upper2Bits As Byte = (data_count(1) >> 6) And &H3
 
                     Dim Lower4Bits As Byte = data_count(1) And &HF
@@ -556,8 +553,8 @@ Public Class C5_MUSIC
     '助眠播放上升阶段总时间
     Public Function Room_Up_volume_gradient(data_count As Byte(), MUSIC As StringBuilder) As StringBuilder
         Try
-            Dim serialnumberb1 As Byte = data_count(13)
-            MUSIC.Append($" 助眠播放上升阶段总时间:{serialnumberb1}s,")
+            Dim riseTime As Byte = data_count(13)
+            MUSIC.Append($" 助眠播放上升阶段总时间:{riseTime}s,")
             MUSIC = Room_Drop_volume_gradient(data_count, MUSIC)
         Catch ex As Exception
             WriteErrorLog(ex)
@@ -568,15 +565,15 @@ Public Class C5_MUSIC
     '助眠播放下降阶段总时间，助眠最高音量，助眠最低音量
     Public Function Room_Drop_volume_gradient(data_count As Byte(), MUSIC As StringBuilder) As StringBuilder
         Try
-            Dim serialnumberb2 As Byte = data_count(14)
-            MUSIC.Append($"助眠播放下降阶段总时间:{serialnumberb2}s,")
+            Dim fallTime As Byte = data_count(14)
+            MUSIC.Append($"助眠播放下降阶段总时间:{fallTime}s,")
 
             ' Bytes 15 and 16 are the sleep-aid highest and lowest volume, printed as plain
             ' decimal.
-            Dim a As Byte = data_count(15)
-            Dim b As Byte = data_count(16)
-            MUSIC.Append($"助眠最高音量:{a},")
-            MUSIC.Append($"助眠最低音量:{b};")
+            Dim highestVolume As Byte = data_count(15)
+            Dim lowestVolume As Byte = data_count(16)
+            MUSIC.Append($"助眠最高音量:{highestVolume},")
+            MUSIC.Append($"助眠最低音量:{lowestVolume};")
         Catch ex As Exception
             WriteErrorLog(ex)
         End Try
@@ -593,7 +590,6 @@ Public Class C5_MUSIC
                 '发送
                 Case &H23
                     MUSIC.Add("发送")
-                    Dim ByteValue As Byte = data_count(1)
                     Dim Upper2Bits As Byte = (data_count(1) >> 6) And &H3
 
                     Dim Lower4Bits As Byte = data_count(1) And &HF
@@ -620,7 +616,6 @@ Public Class C5_MUSIC
                     '回复
                 Case &H33
                     MUSIC.Add("回复")
-                    Dim ByteValue As Byte = data_count(1)
                     Dim Upper2Bits As Byte = (data_count(1) >> 6) And &H3
 
                     Dim Lower4Bits As Byte = data_count(1) And &HF
@@ -662,7 +657,6 @@ Public Class C5_MUSIC
         ' Reads bytes 10 to 17 and prints each as two uppercase hex digits, not as decimal like
         ' the other handlers. For example, 0x32 prints as 32, not 50.
         Try
-            Dim a = data_count(9)
 
             ' BitConverter.ToString gives one two-digit pair per byte from index 10 to the end,
             ' joined by '-', so the split yields one entry per byte.
@@ -707,7 +701,6 @@ Public Class C5_MUSIC
                 '发送
                 Case &H24
                     MUSIC.Add("发送")
-                    Dim ByteValue As Byte = data_count(1)
                     Dim Upper2Bits As Byte = (data_count(1) >> 6) And &H3
 
                     Dim Lower4Bits As Byte = data_count(1) And &HF
@@ -725,7 +718,6 @@ Public Class C5_MUSIC
                     '回复
                 Case &H34
                     MUSIC.Add("回复")
-                    Dim ByteValue As Byte = data_count(1)
                     Dim Upper2Bits As Byte = (data_count(1) >> 6) And &H3
 
                     Dim Lower4Bits As Byte = data_count(1) And &HF
@@ -770,16 +762,16 @@ Public Class C5_MUSIC
             End Select
 
             '默认音量
-            Dim a As String = $"默认音量:{data_count(9)},"
+            Dim defaultVolume As String = $"默认音量:{data_count(9)},"
             '最大音量
-            Dim b As String = $"最大音量:{data_count(10)},"
+            Dim maxVolume As String = $"最大音量:{data_count(10)},"
             '最小音量
-            Dim c As String = $"最小音量:{data_count(11)},"
+            Dim minVolume As String = $"最小音量:{data_count(11)},"
             '提示音音量
-            Dim d As String = $"提示音音量:{data_count(12)},"
+            Dim promptVolume As String = $"提示音音量:{data_count(12)},"
             '门铃音量
-            Dim e As String = $"门铃音量:{data_count(13)};"
-            str.Append(a).Append(b).Append(c).Append(d).Append(e)
+            Dim doorbellVolume As String = $"门铃音量:{data_count(13)};"
+            str.Append(defaultVolume).Append(maxVolume).Append(minVolume).Append(promptVolume).Append(doorbellVolume)
         Catch ex As Exception
             WriteErrorLog(ex)
         End Try
@@ -795,7 +787,6 @@ Public Class C5_MUSIC
                 '发送
                 Case &H26
                     MUSIC.Add("发送")
-                    Dim ByteValue As Byte = data_count(1)
                     Dim Upper2Bits As Byte = (data_count(1) >> 6) And &H3
 
                     Dim Lower4Bits As Byte = data_count(1) And &HF
@@ -813,7 +804,6 @@ Public Class C5_MUSIC
                     '回复
                 Case &H36
                     MUSIC.Add("回复")
-                    Dim ByteValue As Byte = data_count(1)
                     Dim Upper2Bits As Byte = (data_count(1) >> 6) And &H3
 
                     Dim Lower4Bits As Byte = data_count(1) And &HF
@@ -860,7 +850,6 @@ Public Class C5_MUSIC
                 '发送
                 Case &H29
                     MUSIC.Add("发送")
-                    Dim ByteValue As Byte = data_count(1)
                     Dim Upper2Bits As Byte = (data_count(1) >> 6) And &H3
 
                     Dim Lower4Bits As Byte = data_count(1) And &HF
@@ -878,7 +867,6 @@ Public Class C5_MUSIC
                     '回复
                 Case &H39
                     MUSIC.Add("回复")
-                    Dim ByteValue As Byte = data_count(1)
                     Dim Upper2Bits As Byte = (data_count(1) >> 6) And &H3
 
                     Dim Lower4Bits As Byte = data_count(1) And &HF
