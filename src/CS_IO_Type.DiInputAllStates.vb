@@ -133,11 +133,11 @@ Partial Public Class CS_IO_Type
     Public Function DI_indicates_input_trigger_level1(data_count() As Byte, str As StringBuilder) As StringBuilder
         Try
 
-            Dim leve1_1 As String = data_count(11) And &H3
-            Dim leve1_2 As String = (data_count(11) >> 2) And &H3
-            Dim leve1_3 As String = (data_count(11) >> 4) And &H3
-            Dim leve1_4 As String = (data_count(11) >> 6) And &H3
-            Select Case leve1_1
+            Dim level_1 As String = data_count(11) And &H3
+            Dim level_2 As String = (data_count(11) >> 2) And &H3
+            Dim level_3 As String = (data_count(11) >> 4) And &H3
+            Dim level_4 As String = (data_count(11) >> 6) And &H3
+            Select Case level_1
                 Case 0
                     str.Append("DI输入触发电平1：DI编号1:不控制此I/O;")
                 Case 1
@@ -145,7 +145,7 @@ Partial Public Class CS_IO_Type
                 Case 2
                     str.Append("DI输入触发电平1：DI编号1:触发电平为高;")
             End Select
-            Select Case leve1_2
+            Select Case level_2
                 Case 0
                     str.Append("DI编号2:不控制此I/O;")
                 Case 1
@@ -153,7 +153,7 @@ Partial Public Class CS_IO_Type
                 Case 2
                     str.Append("DI编号2:触发电平为高;")
             End Select
-            Select Case leve1_3
+            Select Case level_3
                 Case 0
                     str.Append("DI编号3:不控制此I/O;")
                 Case 1
@@ -161,7 +161,7 @@ Partial Public Class CS_IO_Type
                 Case 2
                     str.Append("DI编号3:触发电平为高;")
             End Select
-            Select Case leve1_4
+            Select Case level_4
                 Case 0
                     str.Append("DI编号4:不控制此I/O; ")
                 Case 1
@@ -184,11 +184,11 @@ Partial Public Class CS_IO_Type
     Public Function DI_indicates_input_trigger_level2(data_count() As Byte, str As StringBuilder) As StringBuilder
         Try
 
-            Dim leve1_1 As String = data_count(12) And &H3
-            Dim leve1_2 As String = (data_count(12) >> 2) And &H3
-            Dim leve1_3 As String = (data_count(12) >> 4) And &H3
-            Dim leve1_4 As String = (data_count(12) >> 6) And &H3
-            Select Case leve1_1
+            Dim level_1 As String = data_count(12) And &H3
+            Dim level_2 As String = (data_count(12) >> 2) And &H3
+            Dim level_3 As String = (data_count(12) >> 4) And &H3
+            Dim level_4 As String = (data_count(12) >> 6) And &H3
+            Select Case level_1
                 Case 0
                     str.Append("DI输入触发电平2：DI编号5:不控制此I/O;")
                 Case 1
@@ -196,7 +196,7 @@ Partial Public Class CS_IO_Type
                 Case 2
                     str.Append("DI输入触发电平2：DI编号5:触发电平为高;")
             End Select
-            Select Case leve1_2
+            Select Case level_2
                 Case 0
                     str.Append("DI编号6:不控制此I/O;")
                 Case 1
@@ -204,7 +204,7 @@ Partial Public Class CS_IO_Type
                 Case 2
                     str.Append("DI编号6:触发电平为高;")
             End Select
-            Select Case leve1_3
+            Select Case level_3
                 Case 0
                     str.Append("DI编号7:不控制此I/O;")
                 Case 1
@@ -212,7 +212,7 @@ Partial Public Class CS_IO_Type
                 Case 2
                     str.Append("DI编号7:触发电平为高;")
             End Select
-            Select Case leve1_4
+            Select Case level_4
                 Case 0
                     str.Append("DI编号8:不控制此I/O; ")
                 Case 1
@@ -235,11 +235,11 @@ Partial Public Class CS_IO_Type
     Public Function DI_indicates_input_trigger_level3(data_count() As Byte, str As StringBuilder) As StringBuilder
         Try
 
-            Dim leve1_1 As String = data_count(13) And &H3
-            Dim leve1_2 As String = (data_count(13) >> 2) And &H3
-            Dim leve1_3 As String = (data_count(13) >> 4) And &H3
-            Dim leve1_4 As String = (data_count(13) >> 6) And &H3
-            Select Case leve1_1
+            Dim level_1 As String = data_count(13) And &H3
+            Dim level_2 As String = (data_count(13) >> 2) And &H3
+            Dim level_3 As String = (data_count(13) >> 4) And &H3
+            Dim level_4 As String = (data_count(13) >> 6) And &H3
+            Select Case level_1
                 Case 0
                     str.Append("DI输入触发电平3：DI编号9:不控制此I/O;")
                 Case 1
@@ -247,7 +247,7 @@ Partial Public Class CS_IO_Type
                 Case 2
                     str.Append("DI输入触发电平3：DI编号9:触发电平为高;")
             End Select
-            Select Case leve1_2
+            Select Case level_2
                 Case 0
                     str.Append("DI编号10:不控制此I/O;")
                 Case 1
@@ -255,7 +255,7 @@ Partial Public Class CS_IO_Type
                 Case 2
                     str.Append("DI编号10:触发电平为高;")
             End Select
-            Select Case leve1_3
+            Select Case level_3
                 Case 0
                     str.Append("DI编号11:不控制此I/O;")
                 Case 1
@@ -263,7 +263,7 @@ Partial Public Class CS_IO_Type
                 Case 2
                     str.Append("DI编号11:触发电平为高;")
             End Select
-            Select Case leve1_4
+            Select Case level_4
                 Case 0
                     str.Append("DI编号12:不控制此I/O; ")
                 Case 1
@@ -286,11 +286,11 @@ Partial Public Class CS_IO_Type
     Public Function DI_indicates_input_trigger_level4(data_count() As Byte, str As StringBuilder) As StringBuilder
         Try
 
-            Dim leve1_1 As String = data_count(14) And &H3
-            Dim leve1_2 As String = (data_count(14) >> 2) And &H3
-            Dim leve1_3 As String = (data_count(14) >> 4) And &H3
-            Dim leve1_4 As String = (data_count(14) >> 6) And &H3
-            Select Case leve1_1
+            Dim level_1 As String = data_count(14) And &H3
+            Dim level_2 As String = (data_count(14) >> 2) And &H3
+            Dim level_3 As String = (data_count(14) >> 4) And &H3
+            Dim level_4 As String = (data_count(14) >> 6) And &H3
+            Select Case level_1
                 Case 0
                     str.Append("DI输入触发电平4：DI编号13:不控制此I/O;")
                 Case 1
@@ -298,7 +298,7 @@ Partial Public Class CS_IO_Type
                 Case 2
                     str.Append("DI输入触发电平4：DI编号13:触发电平为高;")
             End Select
-            Select Case leve1_2
+            Select Case level_2
                 Case 0
                     str.Append("DI编号14:不控制此I/O;")
                 Case 1
@@ -306,7 +306,7 @@ Partial Public Class CS_IO_Type
                 Case 2
                     str.Append("DI编号14:触发电平为高;")
             End Select
-            Select Case leve1_3
+            Select Case level_3
                 Case 0
                     str.Append("DI编号15:不控制此I/O;")
                 Case 1
@@ -314,7 +314,7 @@ Partial Public Class CS_IO_Type
                 Case 2
                     str.Append("DI编号15:触发电平为高;")
             End Select
-            Select Case leve1_4
+            Select Case level_4
                 Case 0
                     str.Append("DI编号16:不控制此I/O; ")
                 Case 1
@@ -370,16 +370,16 @@ Partial Public Class CS_IO_Type
             ' Bits 7-6 of byte 1 select first send or resend and single or group send. Bits 3-0
             ' are the send sequence number (0-15), and bits 5-4 are not read. Example: &H83 yields
             ' "(重发，单发)发送序号：3;".
-            Dim Signlefunction As Byte = (data_count(1) >> 6) And &H3
-            Dim sendserialnumber As Byte = data_count(1) And &HF
-            If Signlefunction = 0 Then
-                str.Append(String.Format("(首发，单发)发送序号：{0};", sendserialnumber))
-            ElseIf Signlefunction = 1 Then
-                str.Append(String.Format("(首发，群发)发送序号：{0};", sendserialnumber))
-            ElseIf Signlefunction = 2 Then
-                str.Append(String.Format("(重发，单发)发送序号：{0};", sendserialnumber))
-            ElseIf Signlefunction = 3 Then
-                str.Append(String.Format("(重发，群发)发送序号：{0};", sendserialnumber))
+            Dim Send_type As Byte = (data_count(1) >> 6) And &H3
+            Dim Send_num As Byte = data_count(1) And &HF
+            If Send_type = 0 Then
+                str.Append(String.Format("(首发，单发)发送序号：{0};", Send_num))
+            ElseIf Send_type = 1 Then
+                str.Append(String.Format("(首发，群发)发送序号：{0};", Send_num))
+            ElseIf Send_type = 2 Then
+                str.Append(String.Format("(重发，单发)发送序号：{0};", Send_num))
+            ElseIf Send_type = 3 Then
+                str.Append(String.Format("(重发，群发)发送序号：{0};", Send_num))
             End If
             str = All_state(data_count, str, CS_IO_List)
         Catch ex As Exception

@@ -11,12 +11,12 @@ Partial Public Class CS_IO_Type
             ' VB applies >> before And, so each line means (byte >> n) And 3. Each result is
             ' always 0 to 3, so exactly one Case below matches. Example: &HE4 gives 0, 1, 2, 3
             ' from low bits to high.
-            Dim data1 As String = data_count(8) And &H3
-            Dim data12 As String = data_count(8) >> 2 And &H3
-            Dim data13 As String = data_count(8) >> 4 And &H3
-            Dim data14 As String = data_count(8) >> 6 And &H3
+            Dim DO_checkout As String = data_count(8) And &H3
+            Dim DO_number6 As String = data_count(8) >> 2 And &H3
+            Dim DO_number7 As String = data_count(8) >> 4 And &H3
+            Dim DO_number8 As String = data_count(8) >> 6 And &H3
 
-            Select Case data1
+            Select Case DO_checkout
                 Case 0
                     str.Append("参数2：DO_CHECKOUT:不控制此通道;")
                 Case 1
@@ -27,7 +27,7 @@ Partial Public Class CS_IO_Type
                     str.Append("参数2：DO_CHECKOUT:输出翻转;")
             End Select
 
-            Select Case data12
+            Select Case DO_number6
                 Case 0
                     str.Append("DO编号6:不控制此通道;")
                 Case 1
@@ -38,7 +38,7 @@ Partial Public Class CS_IO_Type
                     str.Append("DO编号6:输出翻转;")
             End Select
 
-            Select Case data13
+            Select Case DO_number7
                 Case 0
                     str.Append("DO编号7:不控制此通道;")
                 Case 1
@@ -49,7 +49,7 @@ Partial Public Class CS_IO_Type
                     str.Append("DO编号7:输出翻转;")
             End Select
 
-            Select Case data14
+            Select Case DO_number8
                 Case 0
                     str.Append("DO编号8:不控制此通道;")
                 Case 1
@@ -74,12 +74,12 @@ Partial Public Class CS_IO_Type
     ''' </summary>
     Public Function DO_electric_control_parameters3(ByVal data_count() As Byte, ByVal str As Text.StringBuilder) As Text.StringBuilder
         Try
-            Dim data1 As String = data_count(9) And &H3
-            Dim data12 As String = data_count(9) >> 2 And &H3
-            Dim data13 As String = data_count(9) >> 4 And &H3
-            Dim data14 As String = data_count(9) >> 6 And &H3
+            Dim DO_number9 As String = data_count(9) And &H3
+            Dim DO_number10 As String = data_count(9) >> 2 And &H3
+            Dim DO_number11 As String = data_count(9) >> 4 And &H3
+            Dim DO_number12 As String = data_count(9) >> 6 And &H3
 
-            Select Case data1
+            Select Case DO_number9
                 Case 0
                     str.Append("参数3：DO编号9:不控制此通道;")
                 Case 1
@@ -90,7 +90,7 @@ Partial Public Class CS_IO_Type
                     str.Append("参数3：DO编号9:输出翻转;")
             End Select
 
-            Select Case data12
+            Select Case DO_number10
                 Case 0
                     str.Append("DO编号10:不控制此通道;")
                 Case 1
@@ -101,7 +101,7 @@ Partial Public Class CS_IO_Type
                     str.Append("DO编号10:输出翻转;")
             End Select
 
-            Select Case data13
+            Select Case DO_number11
                 Case 0
                     str.Append("DO编号11:不控制此通道;")
                 Case 1
@@ -112,7 +112,7 @@ Partial Public Class CS_IO_Type
                     str.Append("DO编号11:输出翻转;")
             End Select
 
-            Select Case data14
+            Select Case DO_number12
                 Case 0
                     str.Append("DO编号12:不控制此通道;")
                 Case 1
@@ -134,12 +134,12 @@ Partial Public Class CS_IO_Type
     ''' </summary>
     Public Function DO_electric_control_parameters4(ByVal data_count() As Byte, ByVal str As Text.StringBuilder) As Text.StringBuilder
         Try
-            Dim data1 As String = data_count(10) And &H3
-            Dim data12 As String = data_count(10) >> 2 And &H3
-            Dim data13 As String = data_count(10) >> 4 And &H3
-            Dim data14 As String = data_count(10) >> 6 And &H3
+            Dim DO_number13 As String = data_count(10) And &H3
+            Dim DO_number14 As String = data_count(10) >> 2 And &H3
+            Dim DO_number15 As String = data_count(10) >> 4 And &H3
+            Dim DO_number16 As String = data_count(10) >> 6 And &H3
 
-            Select Case data1
+            Select Case DO_number13
                 Case 0
                     str.Append("参数4：DO编号13:不控制此通道;")
                 Case 1
@@ -150,7 +150,7 @@ Partial Public Class CS_IO_Type
                     str.Append("参数4：DO编号13:输出翻转;")
             End Select
 
-            Select Case data12
+            Select Case DO_number14
                 Case 0
                     str.Append("DO编号14:不控制此通道;")
                 Case 1
@@ -161,7 +161,7 @@ Partial Public Class CS_IO_Type
                     str.Append("DO编号14:输出翻转;")
             End Select
 
-            Select Case data13
+            Select Case DO_number15
                 Case 0
                     str.Append("DO编号15:不控制此通道;")
                 Case 1
@@ -172,7 +172,7 @@ Partial Public Class CS_IO_Type
                     str.Append("DO编号15:输出翻转;")
             End Select
 
-            Select Case data14
+            Select Case DO_number16
                 Case 0
                     str.Append("DO编号16:不控制此通道;")
                 Case 1
@@ -202,11 +202,11 @@ Partial Public Class CS_IO_Type
             For io1 = 1 To 16
                 ' Big-endian: the byte at data_i is the high byte and the next one is the low
                 ' byte. Example: &H01, &H2C gives 300.
-                Dim data1 As String = data_count(data_i + 1) + (data_count(data_i) * 256)
+                Dim Time1 As String = data_count(data_i + 1) + (data_count(data_i) * 256)
                 data_i = data_i + 2
                 ' The raw value counts 100 ms steps, so 300 is logged as 30000ms. The largest
                 ' value, 65535, gives 6553500ms.
-                str.Append(String.Format(" 电动时间{0}:{1}ms;", io1, data1 * 100))
+                str.Append(String.Format(" 电动时间{0}:{1}ms;", io1, Time1 * 100))
             Next
 
         Catch ex As Exception
@@ -225,16 +225,16 @@ Partial Public Class CS_IO_Type
         Try
             ' Bit 7 marks first send (0) or resend (1). Bit 6 marks single (0) or group (1).
             ' Example: &HC5 gives resend, group, sequence 5.
-            Dim data1 As Byte = data_count(1) >> 6 And &H3 '数据类型
-            Dim data3 As Byte = data_count(1) And &HF
-            If data1 = 0 Then
-                str.Append($"(首发，单发)发送序号：{data3};")
-            ElseIf data1 = 1 Then
-                str.Append($"(首发，群发)发送序号：{data3};")
-            ElseIf data1 = 2 Then
-                str.Append($"(重发，单发)发送序号：{data3};")
-            ElseIf data1 = 3 Then
-                str.Append($"(重发，群发)发送序号：{data3};")
+            Dim Send_type As Byte = data_count(1) >> 6 And &H3 '数据类型
+            Dim Send_num As Byte = data_count(1) And &HF
+            If Send_type = 0 Then
+                str.Append($"(首发，单发)发送序号：{Send_num};")
+            ElseIf Send_type = 1 Then
+                str.Append($"(首发，群发)发送序号：{Send_num};")
+            ElseIf Send_type = 2 Then
+                str.Append($"(重发，单发)发送序号：{Send_num};")
+            ElseIf Send_type = 3 Then
+                str.Append($"(重发，群发)发送序号：{Send_num};")
             End If
             ' The DI detection modes start at byte 7, after the header.
             str = DI_Input_detection_mode1(data_count, str)
@@ -250,12 +250,12 @@ Partial Public Class CS_IO_Type
     ''' </summary>
     Public Function DI_Input_detection_mode1(ByVal data_count() As Byte, ByVal str As Text.StringBuilder) As Text.StringBuilder
         Try
-            Dim data1 As String = data_count(7) And &H3
-            Dim data12 As String = data_count(7) >> 2 And &H3
-            Dim data13 As String = data_count(7) >> 4 And &H3
-            Dim data14 As String = data_count(7) >> 6 And &H3
+            Dim mode1_1 As String = data_count(7) And &H3
+            Dim mode1_2 As String = data_count(7) >> 2 And &H3
+            Dim mode1_3 As String = data_count(7) >> 4 And &H3
+            Dim mode1_4 As String = data_count(7) >> 6 And &H3
 
-            Select Case data1
+            Select Case mode1_1
                 Case 0
                     str.Append("DI输入检测模式1：DI编号1:此I/O没控制;")
                 Case 1
@@ -266,7 +266,7 @@ Partial Public Class CS_IO_Type
                     str.Append("DI输入检测模式1：DI编号1:干接点类型;")
             End Select
 
-            Select Case data12
+            Select Case mode1_2
                 Case 0
                     str.Append("DI编号2:此I/O没控制;")
                 Case 1
@@ -277,7 +277,7 @@ Partial Public Class CS_IO_Type
                     str.Append("DI编号2:干接点类型;")
             End Select
 
-            Select Case data13
+            Select Case mode1_3
                 Case 0
                     str.Append("DI编号3:此I/O没控制;")
                 Case 1
@@ -288,7 +288,7 @@ Partial Public Class CS_IO_Type
                     str.Append("DI编号3:干接点类型;")
             End Select
 
-            Select Case data14
+            Select Case mode1_4
                 Case 0
                     str.Append("DI编号4:此I/O没控制; ")
                 Case 1
@@ -311,12 +311,12 @@ Partial Public Class CS_IO_Type
     ''' </summary>
     Public Function DI_Input_detection_mode2(ByVal data_count() As Byte, ByVal str As Text.StringBuilder) As Text.StringBuilder
         Try
-            Dim data1 As String = data_count(8) And &H3
-            Dim data12 As String = data_count(8) >> 2 And &H3
-            Dim data13 As String = data_count(8) >> 4 And &H3
-            Dim data14 As String = data_count(8) >> 6 And &H3
+            Dim mode2_1 As String = data_count(8) And &H3
+            Dim mode2_2 As String = data_count(8) >> 2 And &H3
+            Dim mode2_3 As String = data_count(8) >> 4 And &H3
+            Dim mode2_4 As String = data_count(8) >> 6 And &H3
 
-            Select Case data1
+            Select Case mode2_1
                 Case 0
                     str.Append("DI输入检测模式2：DI编号5:此I/O没控制;")
                 Case 1
@@ -327,7 +327,7 @@ Partial Public Class CS_IO_Type
                     str.Append("DI输入检测模式2：DI编号5:干接点类型;")
             End Select
 
-            Select Case data12
+            Select Case mode2_2
                 Case 0
                     str.Append("DI编号6:此I/O没控制;")
                 Case 1
@@ -338,7 +338,7 @@ Partial Public Class CS_IO_Type
                     str.Append("DI编号6:干接点类型;")
             End Select
 
-            Select Case data13
+            Select Case mode2_3
                 Case 0
                     str.Append("DI编号7:此I/O没控制;")
                 Case 1
@@ -348,7 +348,7 @@ Partial Public Class CS_IO_Type
                 Case 3
                     str.Append("DI编号7:干接点类型;")
             End Select
-            Select Case data14
+            Select Case mode2_4
                 Case 0
                     str.Append("DI编号8:此I/O没控制; ")
                 Case 1

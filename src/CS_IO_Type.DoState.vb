@@ -14,17 +14,17 @@ Partial Public Class CS_IO_Type
         ' number 5.
         Try
             '编号1
-            Dim serial_num1 As Byte = (data_count(1) >> 6) And &H3
-            Dim serial_num2 As Byte = data_count(1) And &HF
+            Dim Send_type As Byte = (data_count(1) >> 6) And &H3
+            Dim Send_num As Byte = data_count(1) And &HF
             ' The two-bit value can only be 0 to 3, so exactly one branch always matches.
-            If serial_num1 = 0 Then
-                sb.Append(String.Format("(首发，单发)发送序号：{0};", serial_num2))
-            ElseIf serial_num1 = 1 Then
-                sb.Append(String.Format("(首发，群发)发送序号：{0};", serial_num2))
-            ElseIf serial_num1 = 2 Then
-                sb.Append(String.Format("(重发，单发)发送序号：{0};", serial_num2))
-            ElseIf serial_num1 = 3 Then
-                sb.Append(String.Format("(重发，群发)发送序号：{0};", serial_num2))
+            If Send_type = 0 Then
+                sb.Append(String.Format("(首发，单发)发送序号：{0};", Send_num))
+            ElseIf Send_type = 1 Then
+                sb.Append(String.Format("(首发，群发)发送序号：{0};", Send_num))
+            ElseIf Send_type = 2 Then
+                sb.Append(String.Format("(重发，单发)发送序号：{0};", Send_num))
+            ElseIf Send_type = 3 Then
+                sb.Append(String.Format("(重发，群发)发送序号：{0};", Send_num))
             End If
             ' Channel text is appended after the header. Each step of the chain catches its own
             ' errors, so a short array still yields the text decoded up to that point.
@@ -298,17 +298,17 @@ Partial Public Class CS_IO_Type
         Dim sb As New System.Text.StringBuilder
         Try
             '编号1
-            Dim serial_num1 As Byte = (data_count(1) >> 6) And &H3
-            Dim serial_num2 As Byte = data_count(1) And &HF
+            Dim Send_type As Byte = (data_count(1) >> 6) And &H3
+            Dim Send_num As Byte = data_count(1) And &HF
 
-            If serial_num1 = 0 Then
-                sb.Append(String.Format("(首发，单发)发送序号：{0};", serial_num2))
-            ElseIf serial_num1 = 1 Then
-                sb.Append(String.Format("(首发，群发)发送序号：{0};", serial_num2))
-            ElseIf serial_num1 = 2 Then
-                sb.Append(String.Format("(重发，单发)发送序号：{0};", serial_num2))
-            ElseIf serial_num1 = 3 Then
-                sb.Append(String.Format("(重发，群发)发送序号：{0};", serial_num2))
+            If Send_type = 0 Then
+                sb.Append(String.Format("(首发，单发)发送序号：{0};", Send_num))
+            ElseIf Send_type = 1 Then
+                sb.Append(String.Format("(首发，群发)发送序号：{0};", Send_num))
+            ElseIf Send_type = 2 Then
+                sb.Append(String.Format("(重发，单发)发送序号：{0};", Send_num))
+            ElseIf Send_type = 3 Then
+                sb.Append(String.Format("(重发，群发)发送序号：{0};", Send_num))
             End If
             sb = DO_electric_control_parameters1(data_count, sb)
         Catch ex As Exception
