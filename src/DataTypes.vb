@@ -15,15 +15,13 @@ Public Class DataTypes
 
     Public Shared Function Parsing_C5_MUSIC(data_count As Byte()) As Boolean
         Try
-            Dim count As UInteger = CType(data_count.Length, UInteger)
             ' The sum covers the whole frame including its own check byte, so a valid frame's
             ' bytes add to 0xFF mod 256, e.g. 10 20 CF. Frames over 255 bytes overflow CByte and
             ' return False.
-            If GetSumCheckMod(data_count, CByte(count)) = 0 Then
-                Dim len As UInteger = CType(data_count.Count, UInteger)
+            If GetSumCheckMod(data_count, CByte(data_count.Length)) = 0 Then
                 ' Frame length must equal byte 4 plus byte 5, e.g. 6 and 2 for an 8-byte frame.
                 ' Short frames, or a sum above 255, throw and return False.
-                If len = CByte(data_count(5) + data_count(4)) Then
+                If data_count.Length = data_count(5) + data_count(4) Then
                     Return True
                 End If
             End If
@@ -35,11 +33,9 @@ Public Class DataTypes
 
     Public Shared Function Parsing_CS_IO(data_count As Byte()) As Boolean
         Try
-            Dim count As UInteger = CType(data_count.Length, UInteger)
-            If GetSumCheckMod(data_count, CByte(count)) = 0 Then
-                Dim len As UInteger = CType(data_count.Count, UInteger)
+            If GetSumCheckMod(data_count, CByte(data_count.Length)) = 0 Then
                 ' Byte 4 alone holds the total frame length.
-                If len = data_count(4) Then
+                If data_count.Length = data_count(4) Then
                     Return True
                 End If
             End If
@@ -70,13 +66,13 @@ Public Class DataTypes
         Dim HeadArray() As Byte = {&HAA, &H55}
         Dim CRC16() As Byte
         Dim HeadResult() As Byte
-        Dim LengthResult() As Byte = {0, 0}
+        Dim CRCResult() As Byte
         Dim DataLength As Integer
         Dim MdataLength As Integer
         Dim CheckLength As Integer = Mdata_content.Length - 2
         CRC16 = Mdata_content.Skip(CheckLength).Take(2).ToArray
         Dim Mdata() As Byte = Mdata_content.Take(CheckLength).ToArray
-        LengthResult = GetCRC16CheckSum(Mdata, Mdata.Length)
+        CRCResult = GetCRC16CheckSum(Mdata, Mdata.Length)
         HeadResult = Mdata_content.Skip(0).Take(2).ToArray
         DataLength = Mdata_content(3) * &H100 + Mdata_content(2)
         MdataLength = Mdata_content.Length
@@ -84,7 +80,7 @@ Public Class DataTypes
         If HeadResult(0) = HeadArray(0) And HeadResult(1) = HeadArray(1) Then
             If DataLength = MdataLength Then
                 If FixedID = "T3SA" Then
-                    If LengthResult(0) = CRC16(0) And LengthResult(1) = CRC16(1) Then
+                    If CRCResult(0) = CRC16(0) And CRCResult(1) = CRC16(1) Then
                         Dim Network_Data As New NetworkData
                         Network_Data.Parsing_Network_Data(Mdata_content, Type_Param, state)
                     Else
@@ -114,17 +110,17 @@ Public Class DataTypes
     ''' </summary>
     Public Shared Function GetCRC16CheckSum(dataBuff As Byte(), length As Integer) As Byte()
         Dim crc16word As UInteger = &HFFFF
-        Dim CRC16 As UInteger = &HA001
+        Dim Polynomial As UInteger = &HA001
         For I As Integer = 0 To (length - 1)
             crc16word = (crc16word And &HFFFF)
             crc16word = crc16word Xor dataBuff(I) 'XOR
             For j As Integer = 0 To 7
-                crc16word = IIf((crc16word And &H1) = 0, crc16word >> 1, (crc16word >> 1) Xor CRC16)
+                crc16word = If((crc16word And &H1) = 0, crc16word >> 1, (crc16word >> 1) Xor Polynomial)
             Next
         Next
 
         crc16word = (crc16word And &HFFFF)
-        Dim crc16Array() As Byte = BitConverter.GetBytes(UInt16.Parse(crc16word))
+        Dim crc16Array() As Byte = BitConverter.GetBytes(CUShort(crc16word))
         Return crc16Array
     End Function
 
