@@ -21,8 +21,8 @@ Public Class NetworkData
             Dim function_code As Byte = data_content(8)    '帧功能码
             ' Two-byte fields are little-endian, low byte first. Byte 9 = &H34 and byte 10 = &H12
             ' give 18 * 256 + 52 = 4660.
-            Dim frame_number As Integer = (CInt(data_content(10)) * 256 + data_content(9))  '帧号
-            Dim project_number As Integer = (CInt(data_content(12)) * 256 + data_content(11)) '项目编号
+            Dim frame_number As Integer = (data_content(10) * 256 + data_content(9))  '帧号
+            Dim project_number As Integer = (data_content(12) * 256 + data_content(11)) '项目编号
             Type_Param.Add(String.Format("帧号:{0}", frame_number))
             ' Only the last two octets travel in the frame; the first two are always the fixed
             ' text "192.168".
@@ -375,11 +375,11 @@ Public Class NetworkData
                                 sb.Append(String.Format("设备参数{0}：上报设备类型:{1}(空气质量检测设备);上报设备地址:{2};", j, report_device_type, report_device_address))
                                 Select Case data(number + 3) And &HF
                                     Case 1
-                                        sb.Append(String.Format("002浓度:{0}", CInt(data(number + 5)) * 256 + data(number + 4)))
+                                        sb.Append(String.Format("002浓度:{0}", data(number + 5) * 256 + data(number + 4)))
                                     Case 2
-                                        sb.Append(String.Format("甲醛浓度:{0}", CInt(data(number + 5)) * 256 + data(number + 4)))
+                                        sb.Append(String.Format("甲醛浓度:{0}", data(number + 5) * 256 + data(number + 4)))
                                 End Select
-                                sb.Append(String.Format("设备内容:{0}", CInt(data(number + 5)) * 256 + data(number + 4)))
+                                sb.Append(String.Format("设备内容:{0}", data(number + 5) * 256 + data(number + 4)))
                             Case 10
                                 sb.Append(String.Format("设备参数{0}：上报设备类型:{1}(插卡取电);上报设备地址:{2};上报设备状态:{3};", j,
                                                                                              report_device_type, report_device_address, report_device_state))
@@ -521,7 +521,7 @@ Public Class NetworkData
                     For j As Integer = 1 To data(number)
                         Dim fault_device_type As String = data(number + 1)      '故障设备类型
                         Dim fault_device_address As String = data(number + 2)       '故障设备地址
-                        Dim fault_device_clibarator_address As String = data(number + 4) * 256 + data(number + 3)       '故障设备回路地址
+                        Dim fault_device_loop_address As String = data(number + 4) * 256 + data(number + 3)       '故障设备回路地址
                         Dim fault_device_state As String = data(number + 5)     '故障设备状态
                         Dim fault_device_gateway As String = data(number + 6)       '故障设备网关
                         Dim fault_device_state_content As String = ""       '故障设备状态内容
@@ -544,7 +544,7 @@ Public Class NetworkData
                                 fault_device_state_content = "1901故障检测次数"
                         End Select
                         sb.Append(String.Format("故障设备参数{0}：故障设备类型:{1};故障设备地址:{2};故障设备的回路地址:{3};故障设备状态:{4};", j,
-                                                                                      fault_device_type, fault_device_address, fault_device_clibarator_address, fault_device_state_content))
+                                                                                      fault_device_type, fault_device_address, fault_device_loop_address, fault_device_state_content))
                         number += 6
                     Next
                 End If
@@ -565,11 +565,11 @@ Public Class NetworkData
                     Dim device_control_type As String = data(number)     '设备控制类型
                     Dim device_control_address As String = data(number + 1)      '设备控制地址
                     ' The loop address is little-endian: bytes &H02 then &H01 give 258.
-                    Dim device_control_clibarator_address As String = data(number + 3) * 256 + data(number + 2)      '控制设备的回路地址
+                    Dim device_control_loop_address As String = data(number + 3) * 256 + data(number + 2)      '控制设备的回路地址
                     Dim device_control_state As String = data(number + 4)       '设备控制输出类型--执行方式
                     Dim device_control_content As String = data(number + 5)     '设备控制输出类型--执行内容
                     sb.Append(String.Format("设备控制参数{0}：设备控制类型:{1};设备控制地址:{2};控制设备的回路地址:{3};控制设备输出类型--执行方式:{4},执行内容:{5};", j,
-                                                                                                      device_control_type, device_control_address, device_control_clibarator_address, device_control_state, device_control_content))
+                                                                                                      device_control_type, device_control_address, device_control_loop_address, device_control_state, device_control_content))
                     number += 6
                 Next
             End If
@@ -631,8 +631,7 @@ Public Class NetworkData
                     Dim number As Integer = data(0) '寄存器个数
                     sb.Append(String.Format("寄存器个数:{0};", number))
                     Dim j As Integer = 1
-                    Dim n As Integer = number
-                    For i As Integer = 1 To n
+                    For i As Integer = 1 To number
                         Dim register As String = String.Format("{0}.{1}.{2}.{3}", {data(j), data(j + 1), data(j + 2), data(j + 3)})   '寄存器地址
                         Dim content As String = System.Text.Encoding.UTF8.GetString(data.Skip(j + 4).Take(4).ToArray)   '寄存器内容
                         sb.Append(String.Format("寄存器地址:{0},寄存器内容:{1};", register, content))
@@ -669,8 +668,7 @@ Public Class NetworkData
                     Dim number As Integer = data(0) '寄存器个数
                     sb.Append(String.Format("寄存器个数:{0};", number))
                     Dim j As Integer = 1
-                    Dim n As Integer = number
-                    For i As Integer = 1 To n
+                    For i As Integer = 1 To number
                         Dim register As String = String.Format("{0}.{1}.{2}.{3}", {data(j), data(j + 1), data(j + 2), data(j + 3)})   '寄存器地址
                         Dim content As String = System.Text.Encoding.UTF8.GetString(data.Skip(j + 4).Take(4).ToArray)   '寄存器内容
                         sb.Append(String.Format("寄存器地址:{0},寄存器内容:{1};", register, content))
