@@ -93,7 +93,7 @@ Public Class C5_MUSIC
             End Select
             ' Runs after the handler, so the list reads in order: command title, then 发送 or 回复,
             ' then the detail string.
-            MUSIC.Add($"{MUSICstr}")
+            MUSIC.Add(MUSICstr)
         Catch ex As Exception
             ' Every handler catches its own errors, so this mostly sees a frame too short to hold
             ' byte 7.

@@ -336,10 +336,10 @@ Partial Public Class CS_IO_Type
         Try
             Dim n As Integer = 15
             For i As Integer = 1 To 16
-                Dim detectingchattering As String = data_count(n)
+                Dim detectingchattering As Integer = data_count(n)
                 n = n + 1
                 ' The printed number is the raw byte times 100, so byte 3 prints as 300.
-                str.Append(String.Format("DI输入检测消抖时间{0}:{1}(10ms); ", i, CDbl(detectingchattering) * 100))
+                str.Append(String.Format("DI输入检测消抖时间{0}:{1}(10ms); ", i, detectingchattering * 100))
             Next
             str = DI_time_detecting_chattering_threshold_value(data_count, str)
         Catch ex As Exception

@@ -202,7 +202,7 @@ Partial Public Class CS_IO_Type
             For io1 = 1 To 16
                 ' Big-endian: the byte at data_i is the high byte and the next one is the low
                 ' byte. Example: &H01, &H2C gives 300.
-                Dim Time1 As String = data_count(data_i + 1) + (data_count(data_i) * 256)
+                Dim Time1 As Integer = data_count(data_i + 1) + (data_count(data_i) * 256)
                 data_i = data_i + 2
                 ' The raw value counts 100 ms steps, so 300 is logged as 30000ms. The largest
                 ' value, 65535, gives 6553500ms.

@@ -12,7 +12,7 @@ Partial Public Class CS_IO_Type
             Dim Valve_pulse_1 As String = data_count(7) And &H3
             ' Writes the whole frame to the console as hyphen-separated hex pairs. A Nothing array
             ' throws here and goes to the Catch, so nothing is appended.
-            Console.WriteLine($"{BitConverter.ToString(data_count)}")
+            Console.WriteLine(BitConverter.ToString(data_count))
 
             Dim Valve_pulse_2 As String = (data_count(7) >> 2) And &H3
             Dim Valve_pulse_3 As String = (data_count(7) >> 4) And &H3
@@ -366,11 +366,10 @@ Partial Public Class CS_IO_Type
                 ' The high byte is at i and the low byte at i+1. For example, &H01 then &H2C gives
                 ' 1*256 + 44 = 300, which is logged as 30000ms. The largest count, 65535, is
                 ' logged as 6553500ms.
-                Dim Time1 As String = data_count(i + 1) + data_count(i) * 256
+                Dim Time1 As Integer = data_count(i + 1) + data_count(i) * 256
                 i += 2
-                ' Time1 holds the count as a string and is converted back to a number for the
-                ' multiplication. If the array ends early, the entries already appended are kept
-                ' and the rest are dropped.
+                ' If the array ends early, the entries already appended are kept and the rest are
+                ' dropped.
                 str.Append($" 电动时间{a}:{Time1 * 100}ms;")
             Next
         Catch ex As Exception

@@ -56,7 +56,7 @@ Partial Public Class CS_IO_Type
             End Select
             ' This runs even when the command code is unknown or byte 4 does not match, so an
             ' empty line is still added. It is skipped only if an exception occurs earlier.
-            CS_IO_List.Add(String.Format("{0}", data_str))
+            CS_IO_List.Add(data_str)
         Catch ex As Exception
             AdminLog.ApplicationLog.WriteErrorLog(ex)
         End Try

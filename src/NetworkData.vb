@@ -131,7 +131,7 @@ Public Class NetworkData
                     Dim port As String = data(13) * 256 + data(12)  '端口
                     ' The MAC address is shown as six hex pairs separated by spaces, for example
                     ' "00 1A 2B 3C 4D 5E".
-                    Dim mac_address As String = String.Format("{0}", BitConverter.ToString(data.Skip(14).Take(6).ToArray).Replace("-", " "))    'mac地址
+                    Dim mac_address As String = BitConverter.ToString(data.Skip(14).Take(6).ToArray).Replace("-", " ")    'mac地址
                     ' UTF-8 decoding keeps zero padding bytes as NUL characters in the string;
                     ' they are not trimmed before display.
                     Dim version_number As String = System.Text.Encoding.UTF8.GetString(data.Skip(20).Take(20).ToArray)

@@ -19,7 +19,7 @@ Namespace Database.Base
             s.Append("Select")
             s.Append(" ")
             ' Column names are joined as given, without backticks, so callers add any quoting.
-            s.Append(String.Format("{0}", String.Join(",", param.SearchColNames)))
+            s.Append(String.Join(",", param.SearchColNames))
             s.Append(" ")
             s.Append("From")
             s.Append(" ")
